@@ -920,7 +920,7 @@ DispMsgBoxVB6_Err:
 
         GL_OSLog.LogPath = i_strLogFile
 
-        Call GL_OSLog.GetOsVersion()
+        Call GL_OSLog.Output()
 
     End Sub
     '-------------------------------------------------------------------------------
