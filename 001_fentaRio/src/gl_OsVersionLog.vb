@@ -23,11 +23,11 @@ Public Class gl_OsVersionLog
     Public Property LogPath As String
 
     ''' <summary>
-    ''' Folder of the executing assembly with a trailing backslash: "C:\App\bin\x.dll" gives
+    ''' Folder of the executing assembly with a trailing separator: "C:\App\bin\x.dll" gives
     ''' "C:\App\bin\". This is the fallback folder for the log.
     ''' </summary>
     Dim strFullPath As String = System.Reflection.Assembly.GetExecutingAssembly.Location
-    Dim strAppPath As String = Strings.Left(strFullPath, strFullPath.LastIndexOf("\")) & "\"
+    Dim strAppPath As String = Strings.Left(strFullPath, strFullPath.LastIndexOf(IO.Path.DirectorySeparatorChar)) & IO.Path.DirectorySeparatorChar
 
 
     ''' <summary>
@@ -325,10 +325,10 @@ Public Class gl_OsVersionLog
                     End If
                     writer.WriteLine("* -- [" & tblRow(0) & "] -- *")
                 End If
-                ' This is the text up to the last backslash. For
+                ' This is the text up to the last backslash or path separator. For
                 ' "HKEY_LOCAL_MACHINE\...\NDP\v4.0" that is "...\NDP", and for a file it is
                 ' its folder. A sub-heading is written when this changes.
-                Dim sPath As String = Left(tblRow(6).ToString, tblRow(6).ToString.LastIndexOf("\"))
+                Dim sPath As String = Left(tblRow(6).ToString, tblRow(6).ToString.LastIndexOfAny({"\"c, IO.Path.DirectorySeparatorChar}))
                 If sPrePath <> sPath Then
                     writer.WriteLine("*** -- " & sPath & " -- ***")
                 End If

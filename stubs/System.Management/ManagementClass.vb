@@ -18,7 +18,8 @@ Public Class ManagementClass
                 os.Properties("OSArchitecture") = If(Environment.Is64BitOperatingSystem, "64-bit", "32-bit")
                 os.Properties("Version") = IO.File.ReadAllText("/proc/sys/kernel/osrelease").Trim()
                 os.Properties("CSDVersion") = Nothing
-                os.Properties("SystemDirectory") = Environment.SystemDirectory
+                ' The system's shared libraries, as System32 holds Windows' own.
+                os.Properties("SystemDirectory") = "/usr/lib"
                 found.Add(os)
             Case "Win32_Processor"
                 ' x86 names the processor in "model name"; Arm kernels may give only the
