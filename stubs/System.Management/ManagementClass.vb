@@ -14,7 +14,7 @@ Public Class ManagementClass
         Select Case _path
             Case "Win32_OperatingSystem"
                 Dim os As New ManagementObject
-                os.Properties("Caption") = ReadValue("/etc/os-release", "=", "PRETTY_NAME").Trim(""""c)
+                os.Properties("Caption") = ReadValue(IO.File.ReadAllLines("/etc/os-release"), "=", "PRETTY_NAME").Trim(""""c)
                 os.Properties("OSArchitecture") = If(Environment.Is64BitOperatingSystem, "64-bit", "32-bit")
                 os.Properties("Version") = IO.File.ReadAllText("/proc/sys/kernel/osrelease").Trim()
                 os.Properties("CSDVersion") = Nothing
@@ -24,21 +24,22 @@ Public Class ManagementClass
             Case "Win32_Processor"
                 ' x86 names the processor in "model name"; Arm kernels may give only the
                 ' implementer and part codes.
+                Dim cpuinfo As String() = IO.File.ReadAllLines("/proc/cpuinfo")
                 Dim cpu As New ManagementObject
-                cpu.Properties("Name") = If(ReadValue("/proc/cpuinfo", ":", "model name"),
-                                            If(ReadValue("/proc/cpuinfo", ":", "Model"),
-                                               "CPU implementer " & ReadValue("/proc/cpuinfo", ":", "CPU implementer") &
-                                               ", part " & ReadValue("/proc/cpuinfo", ":", "CPU part")))
+                cpu.Properties("Name") = If(ReadValue(cpuinfo, ":", "model name"),
+                                            If(ReadValue(cpuinfo, ":", "Model"),
+                                               "CPU implementer " & ReadValue(cpuinfo, ":", "CPU implementer") &
+                                               ", part " & ReadValue(cpuinfo, ":", "CPU part")))
                 found.Add(cpu)
         End Select
         Return New ManagementObjectCollection(found)
     End Function
 
     ''' <summary>
-    ''' The value of the first "name separator value" line of the file, or Nothing.
+    ''' The value of the first "name separator value" line, or Nothing.
     ''' </summary>
-    Private Shared Function ReadValue(file As String, separator As String, name As String) As String
-        For Each line As String In IO.File.ReadAllLines(file)
+    Private Shared Function ReadValue(lines As String(), separator As String, name As String) As String
+        For Each line As String In lines
             Dim at As Integer = line.IndexOf(separator)
             If at > 0 AndAlso line.Substring(0, at).Trim() = name Then Return line.Substring(at + 1).Trim()
         Next
