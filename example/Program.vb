@@ -1,5 +1,3 @@
-Imports gl_SLCommon32
-
 ' Calls each part as a caller would. The era and message tables are the caller's own.
 Module Program
     Sub Main()

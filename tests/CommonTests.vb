@@ -1,10 +1,7 @@
-Imports Xunit
-Imports fentaRio
-
 Public Class CommonTests
     Inherits TempFolderTest
 
-    Private ReadOnly _common As New GL_CommonVB6
+    Private ReadOnly _common As New fentaRio.GL_CommonVB6
 
     <Theory>
     <InlineData("5", "1", "1", "1", "1", True)>

@@ -1,6 +1,3 @@
-Imports Xunit
-Imports gl_SLCommon32
-
 Public Class DateTests
     Private ReadOnly _date As New GL_SLDate
     Private ReadOnly _eras As New ClsVariable.TBL_MAS_CALENDER_INFO With {.era = {

@@ -1,6 +1,3 @@
-Imports Xunit
-Imports gl_SLCommon32
-
 Public Class DialogTests
     Inherits TempFolderTest
 

@@ -1,10 +1,7 @@
-Imports Xunit
-Imports fentaRio
-
 Public Class IniTests
     Inherits TempFolderTest
 
-    Private ReadOnly _common As New GL_CommonVB6
+    Private ReadOnly _common As New fentaRio.GL_CommonVB6
     Private ReadOnly _ini As String = IO.Path.Combine(Folder, "app.ini")
 
     Private Function Read(section As String, key As String) As String

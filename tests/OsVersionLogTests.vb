@@ -1,6 +1,3 @@
-Imports Xunit
-Imports Microsoft.Win32
-
 Public Class OsVersionLogTests
     Inherits TempFolderTest
 
@@ -8,7 +5,7 @@ Public Class OsVersionLogTests
         ' Mono's registry store, in a folder of the test output, with the keys that .NET Framework
         ' setup writes on Windows.
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "registry"))
-        Dim ndp As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP")
+        Dim ndp As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP")
         ndp.CreateSubKey("v4\Client").SetValue("Install", 1)
         ndp.CreateSubKey("v4\Client\1041").SetValue("Install", 1)
         ndp.CreateSubKey("v3.5").SetValue("Install", 0)

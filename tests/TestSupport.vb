@@ -1,6 +1,3 @@
-Imports System.Windows.Forms
-Imports Xunit
-
 ' The dialogs, the registry folder and the log files are shared by the whole process.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
