@@ -23,13 +23,14 @@ static char *trim(char *s)
     return s;
 }
 
-/* Reads the whole file into a null-terminated buffer; NULL when it cannot be read. */
+/* Reads the whole file into a null-terminated buffer; empty when it cannot be read. */
 static char *read_all(const char *path, long *length)
 {
     FILE *f = fopen(path, "rb");
     char *text;
+    *length = 0;
     if (!f)
-        return NULL;
+        return calloc(1, 1);
     fseek(f, 0, SEEK_END);
     *length = ftell(f);
     fseek(f, 0, SEEK_SET);
@@ -83,14 +84,14 @@ int GetPrivateProfileStringA(const char *section, const char *key, const char *d
                              char *buffer, int size, const char *file)
 {
     char line[1024], name[1024], k[1024], v[1024];
-    const char *found = deflt ? deflt : "";
+    const char *found = deflt;
     int in_section = 0;
     long length;
     char *text = read_all(file, &length);
     const char *p = text;
     int n;
 
-    while (p && *p) {
+    while (*p) {
         p = next_line(p, line, sizeof line);
         if (section_of(line, name, sizeof name))
             in_section = strcasecmp(name, section) == 0;
@@ -98,10 +99,6 @@ int GetPrivateProfileStringA(const char *section, const char *key, const char *d
             found = v;
             break;
         }
-    }
-    if (size <= 0) {
-        free(text);
-        return 0;
     }
     n = (int)strlen(found);
     if (n > size - 1)
@@ -116,16 +113,14 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
                                const char *file)
 {
     char line[1024], name[1024], k[1024], v[1024];
-    long length = 0;
+    long length;
     char *text = read_all(file, &length);
     const char *p, *start;
-    /* where the new key goes: after the last line of its section; -1 while it isn't found */
+    /* insert_at: just after the last line of the section; -1 while the section isn't found */
     long insert_at = -1, replace_from = -1, replace_to = -1;
     int in_section = 0;
     FILE *f;
 
-    if (!text)
-        text = calloc(1, 1);
     for (p = text; *p;) {
         start = p;
         p = next_line(p, line, sizeof line);
@@ -149,24 +144,16 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
         free(text);
         return 0;
     }
-    if (replace_from >= 0) {
-        fwrite(text, 1, replace_from, f);
-        fprintf(f, "%s=%s\r\n", key, value);
-        fwrite(text + replace_to, 1, length - replace_to, f);
-    } else if (insert_at >= 0) {
-        fwrite(text, 1, insert_at, f);
-        if (insert_at > 0 && text[insert_at - 1] != '\n')
-            fputs("\r\n", f);
-        fprintf(f, "%s=%s\r\n", key, value);
-        fwrite(text + insert_at, 1, length - insert_at, f);
-    } else {
-        if (length > 0) {
-            fwrite(text, 1, length, f);
-            if (text[length - 1] != '\n')
-                fputs("\r\n", f);
-        }
-        fprintf(f, "[%s]\r\n%s=%s\r\n", section, key, value);
-    }
+    /* a new key goes after its section's last line, or into a new section at the end */
+    if (replace_from < 0)
+        replace_from = replace_to = insert_at >= 0 ? insert_at : length;
+    fwrite(text, 1, replace_from, f);
+    if (replace_from > 0 && text[replace_from - 1] != '\n')
+        fputs("\r\n", f);
+    if (insert_at < 0)
+        fprintf(f, "[%s]\r\n", section);
+    fprintf(f, "%s=%s\r\n", key, value);
+    fwrite(text + replace_to, 1, length - replace_to, f);
     free(text);
     return fclose(f) == 0;
 }
