@@ -9,6 +9,8 @@ Public Class OsVersionLogTests
         ndp.CreateSubKey("v4\Client").SetValue("Install", 1)
         ndp.CreateSubKey("v4\Client\1041").SetValue("Install", 1)
         ndp.CreateSubKey("v3.5").SetValue("Install", 0)
+        ' A version key without "client", which the log skips.
+        ndp.CreateSubKey("v4.0").SetValue("", "deprecated")
     End Sub
 
     <Fact>
@@ -30,6 +32,22 @@ Public Class OsVersionLogTests
         Assert.Matches("v3\.5 +インストールされていない", fwRows)
         Assert.Matches("v4 +インストール済", fwRows)
         Assert.Matches("v4 +日本語化パックインストール済", fwRows)
+        Assert.DoesNotContain("v4.0", fwRows)
+        Assert.DoesNotContain("取得できませんでした", fwRows)
+        Assert.Contains(lines.Skip(app), Function(l) l.StartsWith("fentaRio.dll "))
+    End Sub
+
+    <Fact>
+    Public Sub GetOSVerInfoVB6_NoFrameworkKeyWritesFailureRow()
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft\NET Framework Setup\NDP")
+        Dim log As String = IO.Path.Combine(Folder, "os.log")
+
+        Call New fentaRio.GL_CommonVB6().GetOSVerInfoVB6(log)
+
+        Dim lines As String() = IO.File.ReadAllLines(log, Text.Encoding.Default)
+        Dim fw As Integer = Array.IndexOf(lines, "* -- [FW] -- *")
+        Dim app As Integer = Array.IndexOf(lines, "* -- [APP] -- *")
+        Assert.Equal({"*** -- HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\NET Framework Setup -- ***", "取得できませんでした", ""}, lines.Skip(fw + 1).Take(app - fw - 1).Select(Function(l) l.Trim()))
         Assert.Contains(lines.Skip(app), Function(l) l.StartsWith("fentaRio.dll "))
     End Sub
 

@@ -77,7 +77,8 @@ Public Class gl_OsVersionLog
         Dim regValue As Microsoft.Win32.RegistryKey = Nothing
 
         Dim sRegFolderName As String = Nothing
-        Dim sRegPathName As String = Nothing
+        ' The failure row of the FW part carries this path when no version was tried yet.
+        Dim sRegPathName As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\NET Framework Setup\NDP"
 
         aryDef(3).Key = "FW"
         aryDef(3).FileName = "Microsoft Common Language Runtime Class Library"
@@ -139,7 +140,7 @@ Public Class gl_OsVersionLog
                                             sRegPathName = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\NET Framework Setup\NDP\" & sDirName.ToString & "\client"
                                             regValue = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\" & sDirName.ToString & "\client", False)
                                             aryTemp(3) = sDirName.ToString
-                                            If Registry.GetValue(sRegPathName, "Install", "0").ToString = "1" Then
+                                            If regValue.GetValue("Install", "0").ToString = "1" Then
                                                 aryTemp(4) = "インストール済"
                                             Else
                                                 aryTemp(4) = "インストールされていない"
@@ -150,8 +151,8 @@ Public Class gl_OsVersionLog
                                             SetListTable(aryTemp, tblListTbl)
 
                                         Catch ex As Exception
-                                            ' A version without a "client" key gives Nothing
-                                            ' from Registry.GetValue, and its ToString throws.
+                                            ' A version without a "client" key leaves regValue
+                                            ' Nothing, and reading its Install value throws.
                                             ' That version, and its 1041 check, is then skipped.
                                             Continue For
 
