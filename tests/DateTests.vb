@@ -29,6 +29,7 @@ Public Class DateTests
     <InlineData("H", "31", "5", "1", -2)>
     <InlineData("H", "5", "2", "30", -4)>
     <InlineData("H", "x", "4", "1", -2)>
+    <InlineData("H", "1.5", "4", "1", -2)>
     <InlineData("H", "5", "13", "1", -3)>
     <InlineData("H", "5", "4", "32", -4)>
     Public Sub EraToYear_normal_ReportsWhyItFails(cd As String, year As String, month As String, day As String, expected As Integer)

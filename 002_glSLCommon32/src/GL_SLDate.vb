@@ -387,10 +387,9 @@ Public Class GL_SLDate
             Return -1
         End If
 
-        If Not IsNumeric(year) Then
+        If Not IsNumeric(year) OrElse Not Integer.TryParse(year, i_year) Then
             Return -2
         Else
-            i_year = Integer.Parse(year)
             ' Zero and negative years return -1, so a valid result is always 1 or more.
             If i_year < 1 Then
                 Return -1
@@ -417,10 +416,9 @@ Public Class GL_SLDate
             Return -1
         End If
 
-        If Not IsNumeric(month) Then
+        If Not IsNumeric(month) OrElse Not Integer.TryParse(month, i_month) Then
             Return -2
         Else
-            i_month = Integer.Parse(month)
             ' Only 1..12 is accepted.
             If i_month < 1 OrElse 12 < i_month Then
                 Return -1
@@ -447,10 +445,9 @@ Public Class GL_SLDate
             Return -1
         End If
 
-        If Not IsNumeric(day) Then
+        If Not IsNumeric(day) OrElse Not Integer.TryParse(day, i_day) Then
             Return -2
         Else
-            i_day = Integer.Parse(day)
             ' Only 1..31 is accepted, regardless of month. Whether the day exists in that month is
             ' checked later by DateTime.TryParse.
             If i_day < 1 OrElse 31 < i_day Then
@@ -480,10 +477,9 @@ Public Class GL_SLDate
             Return -1
         End If
 
-        If Not IsNumeric(year) Then
+        If Not IsNumeric(year) OrElse Not Integer.TryParse(year, i_year) Then
             Return -2
         Else
-            i_year = Integer.Parse(year)
             ' Unlike ToYearValue, 0 is accepted here; only negative values are rejected.
             If i_year < 0 Then
                 Return -1
