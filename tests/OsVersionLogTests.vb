@@ -34,7 +34,8 @@ Public Class OsVersionLogTests
         Assert.Matches("v4 +日本語化パックインストール済", fwRows)
         Assert.DoesNotContain("v4.0", fwRows)
         Assert.DoesNotContain("取得できませんでした", fwRows)
-        Assert.Contains(lines.Skip(app), Function(l) l.StartsWith("fentaRio.dll "))
+        Dim fileVersion As String = Diagnostics.FileVersionInfo.GetVersionInfo(GetType(fentaRio.GL_CommonVB6).Assembly.Location).FileVersion
+        Assert.Contains(lines.Skip(app), Function(l) l.StartsWith("fentaRio.dll".PadRight(35) & fileVersion.PadRight(29)))
     End Sub
 
     <Fact>

@@ -757,6 +757,8 @@ FileCloseVB6_Err:
         Exit Function
 
 GetTextFileVB6_Err:
+        ' A file that was opened is closed again, so a read error leaves it neither open nor locked.
+        If intFileNo > 0 Then FileCloseVB6(intFileNo)
         o_strText = String.Empty
         GetTextFileVB6 = False
         Exit Function

@@ -113,6 +113,8 @@ Public Class gl_OsVersionLog
                         For ii As Integer = 0 To arryNDP.Length - 1
                             Dim sDirName As String = arryNDP(ii)
                             sRegFolderName = sDirName
+                            ' The previous version's key is closed before the next is opened.
+                            If regValue IsNot Nothing Then regValue.Close()
                             ' Subkeys not starting with "v" are not versions and are skipped.
                             If sDirName.StartsWith("v") Then
                                 Select Case sDirName.ToString
@@ -213,6 +215,8 @@ Public Class gl_OsVersionLog
             End Select
         Next
 
+        If regValue IsNot Nothing Then regValue.Close()
+        If regKey IsNot Nothing Then regKey.Close()
         regKey = Nothing
         Return True
 
@@ -225,9 +229,9 @@ Public Class gl_OsVersionLog
         Dim sFileVersion As String
 
         Try
-            ' This reports ProductVersion. Files without a version resource give Nothing,
+            ' This reports FileVersion. Files without a version resource give Nothing,
             ' which becomes empty so the padding in SetListTable does not fail.
-            sFileVersion = FileVersionInfo.GetVersionInfo(fiFileInfo.FullName).ProductVersion
+            sFileVersion = FileVersionInfo.GetVersionInfo(fiFileInfo.FullName).FileVersion
             If sFileVersion Is Nothing Then
                 sFileVersion = String.Empty
             End If
@@ -270,6 +274,7 @@ Public Class gl_OsVersionLog
     End Sub
 
     Private Sub outputFile(ByRef tblData As DataTable)
+        Dim writer As StreamWriter = Nothing
         Try
             Dim sDirMbs As String = ConfigurationManager.AppSettings("DIR_ROOT")
             Dim sDirLog As String = ConfigurationManager.AppSettings("DIR_LOG")
@@ -296,7 +301,7 @@ Public Class gl_OsVersionLog
 
             ' False overwrites the previous log on each run. Encoding.Default writes in the
             ' system ANSI code page.
-            Dim writer As StreamWriter = New StreamWriter(sOsVerFilePath, False, Encoding.Default)
+            writer = New StreamWriter(sOsVerFilePath, False, Encoding.Default)
 
             'ﾀｲﾄﾙ行
             Dim sTitle As String
@@ -343,11 +348,15 @@ Public Class gl_OsVersionLog
                 sPrePath = sPath
                 sOutStr = Nothing
             Next
-            writer.Close()
         Catch ex As Exception
             Console.WriteLine("GL_ERR:" & ex.StackTrace.ToString.Trim)
             Console.WriteLine("GL_ERR:" & ex.Message.ToString.Trim)
             Throw ex
+        Finally
+            ' Closed on every path, so a failure while writing leaves no open file.
+            If Not writer Is Nothing Then
+                writer.Close()
+            End If
         End Try
     End Sub
 
