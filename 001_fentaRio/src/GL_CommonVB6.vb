@@ -85,8 +85,8 @@ Public Class GL_CommonVB6
 
         Catch exp As Exception
             ' The stack trace and message go to the console only; the caller just sees -2.
-            Console.WriteLine("GL_ERR:" + exp.StackTrace.ToString.Trim)
-            Console.WriteLine("GL_ERR:" + exp.Message.ToString.Trim)
+            Console.WriteLine("GL_ERR:" + exp.StackTrace.Trim)
+            Console.WriteLine("GL_ERR:" + exp.Message.Trim)
             SLL_SysLog = -2
         Finally
             If Not o_syslog Is Nothing Then
@@ -241,13 +241,13 @@ WriteIniVB6_Err:
         Select Case io_intKeyAscii
             ' Digits are accepted unless i_strNumeric is "0". The other flags work the same way:
             ' any value other than "0" allows that class.
-            Case CByte(AscW("0"c)) To CByte(AscW("9"c))
+            Case AscW("0"c) To AscW("9"c)
                 '数字
                 If i_strNumeric = "0" Then
                     GoTo ChkStringVB6_Err
                 End If
-            Case CByte(AscW("A"c)) To CByte(AscW("Z"c)), _
-                 CByte(AscW("a"c)) To CByte(AscW("z"c))
+            Case AscW("A"c) To AscW("Z"c), _
+                 AscW("a"c) To AscW("z"c)
                 'アルファベット
                 If i_strAlphabet = "0" Then
                     GoTo ChkStringVB6_Err
@@ -260,11 +260,11 @@ WriteIniVB6_Err:
             ' The symbol ranges stop at "&" and resume at "(", so &H27 is not matched here and
             ' falls to the always-rejected case below. 13 is the carriage return sent by Enter and
             ' is governed by i_strMark.
-            Case CByte(AscW("!"c)) To CByte(AscW("&"c)), _
-                 CByte(AscW("("c)) To CByte(AscW("/"c)), _
-                 CByte(AscW(":"c)) To CByte(AscW("@"c)), _
-                 CByte(AscW("["c)) To CByte(AscW("`"c)), _
-                 CByte(AscW("{"c)) To CByte(AscW("~"c)), _
+            Case AscW("!"c) To AscW("&"c), _
+                 AscW("("c) To AscW("/"c), _
+                 AscW(":"c) To AscW("@"c), _
+                 AscW("["c) To AscW("`"c), _
+                 AscW("{"c) To AscW("~"c), _
                  13, _
                  &HA1 To &HA5
                 '記号と漢字、
@@ -651,7 +651,6 @@ ChkExistDirVB6_Err:
                                  ByRef i_strOpenMode As String) As Boolean
 
         Dim intFreeFileNo As Short
-        Dim intFileNo As Short = 0
 
         On Error GoTo FileOpenVB6_Err
 
@@ -688,8 +687,7 @@ ChkExistDirVB6_Err:
                 GoTo FileOpenVB6_Err
         End Select
 
-        intFileNo = intFreeFileNo
-        o_intFileNo = intFileNo
+        o_intFileNo = intFreeFileNo
 
         FileOpenVB6 = True
         Exit Function
@@ -710,7 +708,7 @@ FileOpenVB6_Err:
 
         On Error GoTo FileCloseVB6_Err
 
-        FileClose(CShort(i_intFileNo))
+        FileClose(i_intFileNo)
 
         FileCloseVB6 = True
         Exit Function

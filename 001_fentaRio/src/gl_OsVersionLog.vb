@@ -34,9 +34,6 @@ Public Class gl_OsVersionLog
     ''' OSバージョンファイル出力
     ''' </summary>
     Public Sub Output()
-        Dim tblkey As DataColumn = New DataColumn
-
-        tblkey.DataType = System.Type.GetType("System.String")
         Dim tblListTbl As DataTable = New DataTable("listTbl")
         tblListTbl.Columns.Add("key")
         tblListTbl.Columns.Add("name")
@@ -51,16 +48,16 @@ Public Class gl_OsVersionLog
         Try
             setDataTable(tblListTbl)
         Catch ex As Exception
-            Console.WriteLine("GL_ERR:" & ex.StackTrace.ToString.Trim)
-            Console.WriteLine("GL_ERR:" & ex.Message.ToString.Trim)
+            Console.WriteLine("GL_ERR:" & ex.StackTrace.Trim)
+            Console.WriteLine("GL_ERR:" & ex.Message.Trim)
             Throw ex
         End Try
 
         Try
             outputFile(tblListTbl)
         Catch ex As Exception
-            Console.WriteLine("GL_ERR:" & ex.StackTrace.ToString.Trim)
-            Console.WriteLine("GL_ERR:" & ex.Message.ToString.Trim)
+            Console.WriteLine("GL_ERR:" & ex.StackTrace.Trim)
+            Console.WriteLine("GL_ERR:" & ex.Message.Trim)
             Throw ex
         End Try
     End Sub
@@ -76,7 +73,6 @@ Public Class gl_OsVersionLog
         Dim regKey As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP", False)
         Dim regValue As Microsoft.Win32.RegistryKey = Nothing
 
-        Dim sRegFolderName As String = Nothing
         ' The failure row of the FW part carries this path when no version was tried yet.
         Dim sRegPathName As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\NET Framework Setup\NDP"
 
@@ -112,19 +108,18 @@ Public Class gl_OsVersionLog
                         Dim arryNDP As String() = regKey.GetSubKeyNames
                         For ii As Integer = 0 To arryNDP.Length - 1
                             Dim sDirName As String = arryNDP(ii)
-                            sRegFolderName = sDirName
                             ' The previous version's key is closed before the next is opened.
                             If regValue IsNot Nothing Then regValue.Close()
                             ' Subkeys not starting with "v" are not versions and are skipped.
                             If sDirName.StartsWith("v") Then
-                                Select Case sDirName.ToString
+                                Select Case sDirName
                                     ' These versions keep their Install value on the version
                                     ' key itself. All others are read from their "client"
                                     ' subkey.
                                     Case "v1.1.4322", "v2.0.50727", "v3.0", "v3.5"
-                                        sRegPathName = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\NET Framework Setup\NDP\" & sDirName.ToString
-                                        regValue = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\" & sDirName.ToString, False)
-                                        aryTemp(3) = sDirName.ToString
+                                        sRegPathName = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\NET Framework Setup\NDP\" & sDirName
+                                        regValue = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\" & sDirName, False)
+                                        aryTemp(3) = sDirName
                                         ' A missing Install value falls back to "0" and is
                                         ' reported as not installed.
                                         If Registry.GetValue(sRegPathName, "Install", "0").ToString = "1" Then
@@ -139,9 +134,9 @@ Public Class gl_OsVersionLog
 
                                     Case Else
                                         Try
-                                            sRegPathName = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\NET Framework Setup\NDP\" & sDirName.ToString & "\client"
-                                            regValue = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\" & sDirName.ToString & "\client", False)
-                                            aryTemp(3) = sDirName.ToString
+                                            sRegPathName = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\NET Framework Setup\NDP\" & sDirName & "\client"
+                                            regValue = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\NET Framework Setup\NDP\" & sDirName & "\client", False)
+                                            aryTemp(3) = sDirName
                                             If regValue.GetValue("Install", "0").ToString = "1" Then
                                                 aryTemp(4) = "インストール済"
                                             Else
@@ -171,7 +166,7 @@ Public Class gl_OsVersionLog
                                             ' sRegPathName must still belong to sDirName at this
                                             ' point.
                                             sRegPathName = sRegPathName & "\1041"
-                                            aryTemp(3) = sDirName.ToString
+                                            aryTemp(3) = sDirName
                                             If Registry.GetValue(sRegPathName, "Install", "0").ToString = "1" Then
                                                 aryTemp(4) = "日本語化パックインストール済"
                                             Else
@@ -238,8 +233,8 @@ Public Class gl_OsVersionLog
 
             Return sFileVersion
         Catch ex As Exception
-            Console.WriteLine("GL_ERR:" & ex.StackTrace.ToString.Trim)
-            Console.WriteLine("GL_ERR:" & ex.Message.ToString.Trim)
+            Console.WriteLine("GL_ERR:" & ex.StackTrace.Trim)
+            Console.WriteLine("GL_ERR:" & ex.Message.Trim)
             Throw ex
         End Try
 
@@ -267,8 +262,8 @@ Public Class gl_OsVersionLog
             dataTbl.Rows.Add(rowData)
 
         Catch ex As Exception
-            Console.WriteLine("GL_ERR:" & ex.StackTrace.ToString.Trim)
-            Console.WriteLine("GL_ERR:" & ex.Message.ToString.Trim)
+            Console.WriteLine("GL_ERR:" & ex.StackTrace.Trim)
+            Console.WriteLine("GL_ERR:" & ex.Message.Trim)
             Throw ex
         End Try
     End Sub
@@ -349,8 +344,8 @@ Public Class gl_OsVersionLog
                 sOutStr = Nothing
             Next
         Catch ex As Exception
-            Console.WriteLine("GL_ERR:" & ex.StackTrace.ToString.Trim)
-            Console.WriteLine("GL_ERR:" & ex.Message.ToString.Trim)
+            Console.WriteLine("GL_ERR:" & ex.StackTrace.Trim)
+            Console.WriteLine("GL_ERR:" & ex.Message.Trim)
             Throw ex
         Finally
             ' Closed on every path, so a failure while writing leaves no open file.
