@@ -26,7 +26,6 @@ Public Class GL_SLDate
         Dim lngStart As Integer = 0
         Dim lngEnd As Integer = 0
         Dim lngCalYear As Integer = 0
-        Dim lngInputYmd As Integer = 0
         Dim lngRtnCd As Long = 0
         Dim i As Integer = 0
         Dim lngYear As Integer = 0
@@ -95,8 +94,8 @@ Public Class GL_SLDate
                         ' Null characters are removed from the fixed-width fields. Month and day
                         ' keep their input form, while year_dat drops leading zeros, giving for
                         ' example 1993年4月1日.
-                        o_udtYearDataTbl.month_Renamed = i_udtEraDataTbl.month_Renamed.Replace(vbNullChar, String.Empty).ToString()      '月
-                        o_udtYearDataTbl.day_Renamed = i_udtEraDataTbl.day_Renamed.Replace(vbNullChar, String.Empty).ToString()         '日
+                        o_udtYearDataTbl.month_Renamed = i_udtEraDataTbl.month_Renamed.Replace(vbNullChar, String.Empty)      '月
+                        o_udtYearDataTbl.day_Renamed = i_udtEraDataTbl.day_Renamed.Replace(vbNullChar, String.Empty)         '日
                         o_udtYearDataTbl.year_dat = $"{o_udtYearDataTbl.year_Renamed}年{System.Int32.Parse(o_udtYearDataTbl.month_Renamed)}月{System.Int32.Parse(o_udtYearDataTbl.day_Renamed)}日"
                         lngRtnCd = 0
                         Exit For
@@ -114,8 +113,8 @@ Public Class GL_SLDate
             o_lngRtnCd = lngRtnCd
             EraToYear_normal = True
         Catch ex As Exception
-            Console.WriteLine("GL_ERR:" + ex.StackTrace.ToString().Trim())
-            Console.WriteLine("GL_ERR:" + ex.Message.ToString().Trim())
+            Console.WriteLine("GL_ERR:" + ex.StackTrace.Trim())
+            Console.WriteLine("GL_ERR:" + ex.Message.Trim())
             o_lngRtnCd = lngRtnCd
             o_udtYearDataTbl.year_Renamed = ""
             o_udtYearDataTbl.month_Renamed = ""
@@ -145,7 +144,6 @@ Public Class GL_SLDate
         Dim lngStart As Integer = 0
         Dim lngEnd As Integer = 0
         Dim lngEraYear As Integer = 0
-        Dim lngInputYmd As Integer = 0
         Dim lngRtnCd As Long = 0
         Dim lngYear As Integer = 0
         Dim i As Integer = 0
@@ -188,7 +186,7 @@ Public Class GL_SLDate
             End If
 
             '入力日付
-            lngCalYear = (System.Int32.Parse(i_udtYearDataTbl.year_Renamed) * 10000) + CInt(System.Int32.Parse(i_udtYearDataTbl.month_Renamed) * 100) + System.Int32.Parse(i_udtYearDataTbl.day_Renamed)
+            lngCalYear = (System.Int32.Parse(i_udtYearDataTbl.year_Renamed) * 10000) + (System.Int32.Parse(i_udtYearDataTbl.month_Renamed) * 100) + System.Int32.Parse(i_udtYearDataTbl.day_Renamed)
             lngRtnCd = -1
             For i = 0 To i_lngCalNum - 1
                 lngStart = System.Int32.Parse(i_udtCalTbl.era(i).start_date)  '開始年月日
@@ -200,12 +198,12 @@ Public Class GL_SLDate
                     ' For example, with start 19890108 and input year 1990, the result is 1990 -
                     ' 1988 = 2, and the start year itself is year 1.
                     lngEraYear = System.Int32.Parse(Math.Floor(lngStart / 10000).ToString()) '元号年計算値
-                    o_udtEraDataTbl.era_cd = i_udtCalTbl.era(i).output_cd.Replace(vbNullChar, String.Empty).ToString()    '元号記号
+                    o_udtEraDataTbl.era_cd = i_udtCalTbl.era(i).output_cd.Replace(vbNullChar, String.Empty)    '元号記号
                     Dim yearDiff As Integer = (System.Int32.Parse(i_udtYearDataTbl.year_Renamed) - (lngEraYear - 1))
                     o_udtEraDataTbl.jp_year = CStr(yearDiff) '和暦年
-                    o_udtEraDataTbl.month_Renamed = i_udtYearDataTbl.month_Renamed.Replace(vbNullChar, String.Empty).ToString()     '月
-                    o_udtEraDataTbl.day_Renamed = i_udtYearDataTbl.day_Renamed.Replace(vbNullChar, String.Empty).ToString()         '日
-                    o_udtEraDataTbl.era_dat = $"{i_udtCalTbl.era(i).era_name.Replace(vbNullChar, String.Empty).ToString()}{o_udtEraDataTbl.jp_year}年{System.Int32.Parse(o_udtEraDataTbl.month_Renamed)}月{System.Int32.Parse(o_udtEraDataTbl.day_Renamed)}日"
+                    o_udtEraDataTbl.month_Renamed = i_udtYearDataTbl.month_Renamed.Replace(vbNullChar, String.Empty)     '月
+                    o_udtEraDataTbl.day_Renamed = i_udtYearDataTbl.day_Renamed.Replace(vbNullChar, String.Empty)         '日
+                    o_udtEraDataTbl.era_dat = $"{i_udtCalTbl.era(i).era_name.Replace(vbNullChar, String.Empty)}{o_udtEraDataTbl.jp_year}年{System.Int32.Parse(o_udtEraDataTbl.month_Renamed)}月{System.Int32.Parse(o_udtEraDataTbl.day_Renamed)}日"
                     lngRtnCd = 0
                     Exit For
                 End If
@@ -218,8 +216,8 @@ Public Class GL_SLDate
             o_lngRtnCd = lngRtnCd
             YearToEra_normal = True
         Catch ex As Exception
-            Console.WriteLine("GL_ERR:" + ex.StackTrace.ToString().Trim())
-            Console.WriteLine("GL_ERR:" + ex.Message.ToString().Trim())
+            Console.WriteLine("GL_ERR:" + ex.StackTrace.Trim())
+            Console.WriteLine("GL_ERR:" + ex.Message.Trim())
             o_lngRtnCd = lngRtnCd
             o_udtEraDataTbl.era_cd = ""
             o_udtEraDataTbl.jp_year = ""
@@ -253,7 +251,6 @@ Public Class GL_SLDate
 
         Dim udtYearStandard As ClsVariable.YEAR_DATA_INFO   '西暦2(基準日)用
 
-        Dim i As Integer
         Dim lngYmdBirth As Integer      '誕生日を西暦変換(YYYYMM)
         Dim lngYmdStandard As Integer   '基準日を西暦変換(YYYYMM)
         Dim lngAge As Integer          '年齢を作成
@@ -357,8 +354,8 @@ Public Class GL_SLDate
 
             ConvToAge1 = True
         Catch ex As Exception
-            Console.WriteLine("GL_ERR:" + ex.StackTrace.ToString().Trim())
-            Console.WriteLine("GL_ERR:" + ex.Message.ToString().Trim())
+            Console.WriteLine("GL_ERR:" + ex.StackTrace.Trim())
+            Console.WriteLine("GL_ERR:" + ex.Message.Trim())
             o_lngAge = 0
             ' The Boolean result is the success flag. If the exception came from a parse rather
             ' than one of the checks above, o_lngRtnCd stays 0.
@@ -506,11 +503,8 @@ Public Class GL_SLDate
         EraToYearNoDay = 0
 
         Dim lngStart As Integer = 0
-        Dim cur As Integer = 0
         Dim lngEnd As Integer = 0
         Dim lngCalYear As Integer = 0
-        Dim lngInputYmd As Integer = 0
-        Dim lngRtnCd As Integer = 0
         Dim lngYear As Integer = 0
         Dim i As Integer = 0
         Dim kaishi As String
